@@ -102,6 +102,22 @@ Public Class PrincTests
     End Sub
 
     <Fact>
+    Public Sub ItemThatFailsIsReportedAndTheOthersGoOn()
+        Dim Mes As String = Format(Elem("velho.txt", 5), "yyyy-MM")
+        Elem("pasta", 5, "dentro.txt")
+        Directory.CreateDirectory(Path.Combine(Destino, Mes))
+        File.WriteAllText(Path.Combine(Destino, Mes, "velho.txt"), "outro")
+
+        Dim Saida As String = Executa("-origem", Origem, "-destino", Destino, "-naoelimina")
+
+        Assert.Contains("[ERRO] Erro ao tratar elemento '" + Path.Combine(Origem, "velho.txt") + "'", Saida)
+        Assert.Equal("outro", File.ReadAllText(Path.Combine(Destino, Mes, "velho.txt")))
+        Assert.True(File.Exists(Path.Combine(Destino, Mes, "pasta", "dentro.txt")))
+        Assert.Matches("arquivos copiados \(da origem\): +0\r?\n", Saida)
+        Assert.Matches("rios copiados \(da origem\): +1\r?\n", Saida)
+    End Sub
+
+    <Fact>
     Public Sub OnlyItemsOlderThanQtdLocalMonthsAreSent()
         Elem("um.txt", 1)
         Dim Mes As String = Format(Elem("dois.txt", 2), "yyyy-MM")
