@@ -43,9 +43,9 @@ Module Princ
                 Case "-help"
                     Help = True
             End Select
-            ' Advancing the loop variable skips the token after every option, so arguments are
-            ' read as option/value pairs.
-            I += 1
+            ' Advancing the loop variable skips the token after an option that takes a value;
+            ' -naoelimina and -help take none.
+            If sArg <> "-naoelimina" And sArg <> "-help" Then I += 1
         Next
 
         Console.WriteLine(vbCrLf + vbCrLf + "MovePorMes - V01.00 - Copia de arquivos organizando por mês" + vbCrLf)
@@ -153,9 +153,8 @@ Module Princ
                 If Not Directory.Exists(DiretTmp) Then
                     Directory.CreateDirectory(DiretTmp)
                 End If
-                ' Replace swaps every case-sensitive occurrence of Origem in the path for the
-                ' month folder.
-                ElemTmp = Replace(Elem, Origem, DiretTmp)
+                ' The item keeps its own name inside the month folder.
+                ElemTmp = FileExpr(DiretTmp, Path.GetFileName(Elem))
                 If Tipo = "A" Then
                     If Elimina Then
                         ' Move and Copy throw if the target exists; the catch logs it and the

@@ -61,7 +61,7 @@ Public Class PrincTests
         Elem("pasta", 5, "dentro.txt")
         Elem("novo.txt", 0)
 
-        Dim Saida As String = Executa("-origem", Origem, "-destino", Destino)
+        Dim Saida As String = Executa("-origem", Origem + Path.DirectorySeparatorChar, "-destino", Destino)
 
         Assert.Contains("[AVISO]", Saida)
         Assert.True(File.Exists(Path.Combine(Destino, Mes, "velho.txt")))
@@ -79,7 +79,7 @@ Public Class PrincTests
         Dim Mes As String = Format(Elem("velho.txt", 5), "yyyy-MM")
         Elem("pasta", 5, "dentro.txt")
 
-        Dim Saida As String = Executa("-origem", Origem, "-destino", Destino, "-naoelimina")
+        Dim Saida As String = Executa("-naoelimina", "-origem", Origem, "-destino", Destino)
 
         Assert.True(File.Exists(Path.Combine(Destino, Mes, "velho.txt")))
         Assert.True(File.Exists(Path.Combine(Destino, Mes, "pasta", "dentro.txt")))
