@@ -111,14 +111,11 @@ Module Princ
         Console.WriteLine("[INFO] Tempo decorrido:                          " + ExibeSegs(DateDiff(DateInterval.Second, dtaInicio, Now), ExibeSegsOpc.HRS))
     End Sub
 
-    Sub TrataElem(ByVal Arq As String)
+    Sub TrataElem(ByVal Elem As String)
         Try
             Dim Diff As Integer
             Dim Dt As Date = CDate(Nothing)
             Dim Tipo As String = ""
-
-            Dim Elem As String
-            Elem = Arq
 
             If File.Exists(Elem) Then
                 Dim fQuery As New System.IO.FileInfo(Elem)
@@ -182,7 +179,7 @@ Module Princ
             End If
         Catch ex As Exception
             ' Errors are reported per element and processing of the remaining elements continues.
-            Console.WriteLine("[ERRO] Erro ao tratar elemento '" + Arq + "': " + ex.Message + ".")
+            Console.WriteLine("[ERRO] Erro ao tratar elemento '" + Elem + "': " + ex.Message + ".")
         End Try
     End Sub
 End Module
