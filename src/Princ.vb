@@ -114,7 +114,7 @@ Module Princ
     Sub TrataElem(ByVal Elem As String)
         Try
             Dim Diff As Integer
-            Dim Dt As Date = CDate(Nothing)
+            Dim Dt As Date
             Dim Tipo As String = ""
 
             If File.Exists(Elem) Then
